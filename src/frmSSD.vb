@@ -594,7 +594,7 @@ CannotRun:
         chkBootTracing.CheckState = CInt(RegistryManagement.OpenSubKey("SYSTEM\CurrentControlSet\Control\Session Manager\Memory Management\PrefetchParameters", True).GetValue("EnableBootTrace", "0"))
 
 
-        chkclearPageFilesAtShutdown.CheckState = CInt(RegistryManagement.OpenSubKey("SYSTEM\CurrentControlSet\Control\Session Manager\Memory Management", True).GetValue("clearPageFileAtShutdown", "0"))
+        chkclearPageFilesAtShutdown.CheckState = CInt(RegistryManagement.OpenSubKey("SYSTEM\CurrentControlSet\Control\Session Manager\Memory Management", True).GetValue("ClearPageFileAtShutdown", "0"))
 
         GetRegValue2 = RegistryManagement.OpenSubKey("SYSTEM\CurrentControlSet\Control\Session Manager\Memory Management", True).GetValue("LargeSystemCache", "2")
         If GetRegValue2 = 0 Then
