@@ -35,16 +35,19 @@ Public Class WindowsProgramTests
     <Fact>
     Public Sub F9ReportsTrimAndTheBoxSetsIt()
         Dim Reminder As String = "Don't forget to Register for access to Features including TRIM Control, Windows Service Tweaking and Hibernation Control."
-        Using Form As frmSSD = ShowForm()
-            Assert.Equal({"Windows TRIM is Enabled", Reminder}, Answered(Sub() Raise(Form, "OnKeyDown", New KeyEventArgs(Keys.F9))))
+        Dim Form As frmSSD = ShowForm()
+        Dim PressF9 As Action = Sub() Raise(Form, "OnKeyDown", New KeyEventArgs(Keys.F9))
+        Using Form
+            Assert.Equal({"Windows TRIM is Enabled", Reminder}, Answered(PressF9))
             Form.chkAdvancedTRIMDisable.Checked = True
             AssertStandInFile("../DisableDeleteNotify", "1")
-            Assert.Equal({"Windows TRIM is Disabled", Reminder}, Answered(Sub() Raise(Form, "OnKeyDown", New KeyEventArgs(Keys.F9))))
+            Assert.Equal({"Windows TRIM is Disabled", Reminder}, Answered(PressF9))
         End Using
-        Using Form As frmSSD = ShowForm()
+        Form = ShowForm()
+        Using Form
             Assert.True(Form.chkAdvancedTRIMDisable.Checked)
             Process.Start("cmd.exe", "/c fsutil behavior set DisableDeleteNotify 2").WaitForExit()
-            Assert.Equal({"TRIM could not be detected.", Reminder}, Answered(Sub() Raise(Form, "OnKeyDown", New KeyEventArgs(Keys.F9))))
+            Assert.Equal({"TRIM could not be detected.", Reminder}, Answered(PressF9))
             Form.chkAdvancedTRIMDisable.Checked = False
             AssertStandInFile("../DisableDeleteNotify", "0")
         End Using
