@@ -689,7 +689,7 @@ GeneralError:
     Public Sub ServiceManager(ByVal ServiceName As String, ByVal StartupType As String)
         Try
             If DontSave Then Exit Sub
-            Shell("sc.exe config " & ServiceName & " start= " & StartupType, AppWinStyle.Hide)
+            Shell("sc.exe config " & ServiceName & " start= " & StartupType, AppWinStyle.Hide, True)
 
             If StartupType = "disabled" Then
                 Shell("sc.exe stop " & ServiceName, AppWinStyle.Hide)
@@ -730,7 +730,7 @@ GeneralError:
 
         With chkServiceApplicationExperience
 
-            Select Case RegistryManagement.OpenSubKey("System\CurrentControlSet\Services\AeLookupSvc", True).GetValue("Start", "0").ToString
+            Select Case RegistryManagement.OpenSubKey("System\CurrentControlSet\Services\AeLookupSvc", True)?.GetValue("Start", "0").ToString
                 Case Is = "1"
                     .CheckState = CheckState.Checked
                 Case Is = "2"
@@ -746,7 +746,7 @@ GeneralError:
         End With
 
         With chkServiceUxSms
-            Select Case RegistryManagement.OpenSubKey("System\CurrentControlSet\Services\UxSms", True).GetValue("Start", "0").ToString
+            Select Case RegistryManagement.OpenSubKey("System\CurrentControlSet\Services\UxSms", True)?.GetValue("Start", "0").ToString
                 Case Is = "1"
                     .CheckState = CheckState.Checked
                 Case Is = "2"
@@ -762,7 +762,7 @@ GeneralError:
         End With
 
         With chkServiceTabletPC
-            Select Case RegistryManagement.OpenSubKey("System\CurrentControlSet\Services\TabletInputService", True).GetValue("Start", "0").ToString
+            Select Case RegistryManagement.OpenSubKey("System\CurrentControlSet\Services\TabletInputService", True)?.GetValue("Start", "0").ToString
                 Case Is = "1"
                     .CheckState = CheckState.Checked
                 Case Is = "2"
@@ -778,7 +778,7 @@ GeneralError:
         End With
 
         With chkServicesThemes
-            Select Case RegistryManagement.OpenSubKey("System\CurrentControlSet\Services\Themes", True).GetValue("Start", "0").ToString
+            Select Case RegistryManagement.OpenSubKey("System\CurrentControlSet\Services\Themes", True)?.GetValue("Start", "0").ToString
                 Case Is = "1"
                     .CheckState = CheckState.Checked
                 Case Is = "2"
@@ -793,7 +793,7 @@ GeneralError:
         End With
 
         With chkServiceWebClient
-            Select Case RegistryManagement.OpenSubKey("System\CurrentControlSet\Services\WebClient", True).GetValue("Start", "0").ToString
+            Select Case RegistryManagement.OpenSubKey("System\CurrentControlSet\Services\WebClient", True)?.GetValue("Start", "0").ToString
                 Case Is = "1"
                     .CheckState = CheckState.Checked
                 Case Is = "2"
@@ -904,6 +904,7 @@ GeneralError:
     End Sub
 
     Private Sub chkAdvancedWHibernation_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkAdvancedWHibernation.CheckedChanged
+        If DontSave Then Exit Sub
         Try
             If chkAdvancedWHibernation.Checked Then
                 Dim myProcess As New Process()
@@ -911,7 +912,7 @@ GeneralError:
                 myProcess.StartInfo.FileName = "cmd.exe"
                 myProcess.StartInfo.Arguments = "/c powercfg -h on"
                 myProcess.Start()
-                myProcess = Nothing
+                myProcess.Close()
                 CurrentStatus("Hibernation set to On")
                 SaveSetting("SSDMan", "Settings", "HibSetup", True)
             Else
@@ -920,7 +921,7 @@ GeneralError:
                 myProcess.StartInfo.FileName = "cmd.exe"
                 myProcess.StartInfo.Arguments = "/c powercfg -h off"
                 myProcess.Start()
-                myProcess = Nothing
+                myProcess.Close()
                 CurrentStatus("Hibernation set to Off")
                 SaveSetting("SSDMan", "Settings", "HibSetup", False)
             End If
@@ -940,7 +941,7 @@ GeneralError:
                 myProcess.StartInfo.FileName = "cmd.exe"
                 myProcess.StartInfo.Arguments = "/c fsutil behavior set DisableDeleteNotify 1"
                 myProcess.Start()
-                myProcess = Nothing
+                myProcess.Close()
                 CurrentStatus("TRIM Set DisableDeleteNotify to 1")
 
             Else
@@ -949,7 +950,7 @@ GeneralError:
                 myProcess.StartInfo.FileName = "cmd.exe"
                 myProcess.StartInfo.Arguments = "/c fsutil behavior set DisableDeleteNotify 0"
                 myProcess.Start()
-                myProcess = Nothing
+                myProcess.Close()
                 CurrentStatus("TRIM Set DisableDeleteNotify to 0")
 
             End If

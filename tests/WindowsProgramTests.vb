@@ -18,8 +18,12 @@ Public Class WindowsProgramTests
                 Next
             Next
         End Using
-        For Each XPService As String In {"CiSvc", "srservice"}
-            With Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SYSTEM\CurrentControlSet\Services\" & XPService)
+        Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree("SYSTEM\CurrentControlSet\Services\UxSms")
+        Using Form As frmSSD = ShowForm()
+            Assert.Equal({False, True}, {Form.chkServiceUxSms.Enabled, Form.chkServicesThemes.Checked})
+        End Using
+        For Each ServiceName As String In {"CiSvc", "srservice", "UxSms"}
+            With Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SYSTEM\CurrentControlSet\Services\" & ServiceName)
                 .SetValue("Start", 2)
                 .Flush()
             End With
@@ -56,7 +60,6 @@ Public Class WindowsProgramTests
     <Fact>
     Public Sub HibernationBoxRunsPowercfgAndKeepsHibSetup()
         Using Form As frmSSD = ShowForm()
-            AssertStandInFile("../Hibernation", "on")
             Form.chkAdvancedWHibernation.Checked = False
             Assert.Equal("Hibernation set to Off", Form.lblToolbarStatus.Text)
             AssertStandInFile("../Hibernation", "off")
