@@ -397,7 +397,7 @@ Friend Class frmSSD
         End If
     End Sub
 
-    Private Sub DonateToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BuyNowToolStripMenuItem.Click
+    Private Sub BuyNowToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BuyNowToolStripMenuItem.Click
         ShowBuyNow()
     End Sub
 
@@ -526,7 +526,7 @@ CannotRun:
     End Sub
 
     Public Sub SystemCheckup()
-        Dim ColourDesign As String
+        Dim WindowsVersion As String
         Dim TotalMemory As Integer
         Dim TotalMemoryMax As Integer
         TotalMemoryMax = 4000
@@ -545,8 +545,8 @@ CannotRun:
             RAMAdvice = "You may want to look at upgrading your RAM for better performance. You are currently running " & TotalMemory & "MB and it would be recommended to run around " & ((TotalMemoryMax / 2) + 1000) & "MB"
         End If
 
-        ColourDesign = Strings.Left(My.Computer.Info.OSVersion, 3)
-        Select Case ColourDesign
+        WindowsVersion = Strings.Left(My.Computer.Info.OSVersion, 3)
+        Select Case WindowsVersion
             Case Is = "6.1"
                 chkAdvancedTRIMDisable.Enabled = True
 
