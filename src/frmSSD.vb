@@ -123,7 +123,7 @@ Friend Class frmSSD
         End If
 
         SaveValueDWORD("System\CurrentControlSet\Control\Session Manager\Memory Management", _
-                       "ClearPageFileAtShutdown", CInt("0000000" & chkclearPageFilesAtShutdown.CheckState))
+                       "ClearPageFileAtShutdown", chkclearPageFilesAtShutdown.CheckState)
 
     End Sub
 
@@ -229,7 +229,7 @@ Friend Class frmSSD
         End If
 
         If cmdWindowsVistaDefrag.Enabled = False Then
-            Answer = MsgBox("Dont forget to Check the Windows Defrag Schedule to Disable it.", MsgBoxStyle.Information)
+            MsgBox("Dont forget to Check the Windows Defrag Schedule to Disable it.", MsgBoxStyle.Information)
         End If
 
         MsgBox("Please Reboot the Computer for changes to take effect.", MsgBoxStyle.Information)
@@ -296,7 +296,7 @@ Friend Class frmSSD
         End If
 
         If cmdVistaSystemRestore.Enabled = False Then
-            Answer = MsgBox("Dont forget to Check the Windows Scheduler for a Defrag Schedule to Delete it.", MsgBoxStyle.Information)
+            MsgBox("Dont forget to Check the Windows Scheduler for a Defrag Schedule to Delete it.", MsgBoxStyle.Information)
         End If
 
         MsgBox("Please Reboot the Computer for changes to take effect.", MsgBoxStyle.Information)
@@ -435,13 +435,13 @@ CannotRun:
 
         On Error GoTo CannotRun
 
-        Select Case Math.Round(CInt(Strings.Left(My.Computer.Info.OSVersion, 1)), 1)
+        Select Case CInt(Strings.Left(My.Computer.Info.OSVersion, 1))
 
             Case Is = 6
-                System.Diagnostics.Process.Start(System.Environment.SystemDirectory.ToString & "\dfrgui.exe")
+                System.Diagnostics.Process.Start(System.Environment.SystemDirectory & "\dfrgui.exe")
             Case Else
 
-                Call Shell(System.Environment.SystemDirectory.ToString & "\Defrag.exe", vbNormalFocus)
+                Call Shell(System.Environment.SystemDirectory & "\Defrag.exe", vbNormalFocus)
 
         End Select
 
